@@ -168,7 +168,7 @@ namespace DaldeTro
             IImagingFactory a = (IImagingFactory)Activator.CreateInstance(
                 Type.GetTypeFromCLSID(new Guid("327ABDA8-072B-11D3-9D7B-0000F81EF32E")));
 
-            string AppPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
+            string AppPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
             string AppPicPath = AppPath + "\\Skins\\" + MainForm.m_PathSkin;
             // Any failure loading an image shows an error and exits the application.
             try

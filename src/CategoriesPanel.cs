@@ -198,7 +198,7 @@ namespace DaldeTro
             IImagingFactory imgFactory = (IImagingFactory)Activator.CreateInstance(imgFactoryType);
 
             // Loading bitmaps for button
-            string sImagePath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
+            string sImagePath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
             // Same folder layout as MyTool.LoadBitmap: the program folder, then Skins, then the
             // skin path including its resolution subfolder.
             sImagePath += "\\Skins\\" + MainForm.m_PathSkin;

@@ -102,7 +102,7 @@ namespace DaldeTro
             backThread.Start();
 
             IImagingFactory imgFactory = (IImagingFactory)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("327ABDA8-072B-11D3-9D7B-0000F81EF32E")));
-            string m_skinPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + @"\Skins\" + MainForm.m_PathSkin;
+            string m_skinPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + @"\Skins\" + MainForm.m_PathSkin;
             // If any of the four skin images fails to load, the panel shows an error box and exits
             // the application rather than continuing with missing images.
             try

@@ -10,7 +10,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.IO;
 using System.Reflection;
-using StringForUTF8;
 
 using System.Runtime.InteropServices; // use PlatformAPI
 using System.Xml.Serialization;
@@ -74,7 +73,7 @@ namespace DaldeTro
             m_BackImage = MyTool.LoadBitmap(MainForm.m_PathSkin, "bg.alpha.jpg");
 
 			IImagingFactory fac = (IImagingFactory)Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("327ABDA8-072B-11D3-9D7B-0000F81EF32E")));
-			string directory =  Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\Skins\\" + MainForm.m_PathSkin;
+			string directory =  Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "\\Skins\\" + MainForm.m_PathSkin;
 			try
 			{
 				fac.CreateImageFromFile(directory + @"\message.box.png", out m_MessageBox);

@@ -184,8 +184,8 @@ namespace DaldeTro
             m_backgroundImg = null;
             // CodeBase gives the assembly path, so the skin folder is resolved next to the
             // executable.
-            string AppPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
-            string sFilename = AppPath + "\\Skins\\" + MainForm.m_PathSkin + "\\bg.contacts.jpg";
+            string AppPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+            string sFilename = AppPath + "/Skins/" + MainForm.m_PathSkin + "/bg.contacts.jpg";
 
             // A missing or unreadable background file leaves m_backgroundImg null instead of
             // failing construction.
@@ -857,8 +857,8 @@ namespace DaldeTro
                 c_OFFSET_TEXT_POS_Y_1 *= 2;
                 c_OFFSET_TEXT_POS_Y_2 *= 2;
             }
-            string AppPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
-            string sFilename = AppPath + "\\Skins\\" + MainForm.m_PathSkin + "\\null.contact.picture.png";
+            string AppPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+            string sFilename = AppPath + "/Skins/" + MainForm.m_PathSkin + "/null.contact.picture.png";
             
             // A missing placeholder image leaves m_NullContactPicture null.
             try

@@ -421,7 +421,7 @@ namespace DaldeTro
             // SAMPLE: Your SMS message is "I: HELLO123" then 'HELLO123' is passed to the executable.
             
             // get the app and path
-            string pocketCalSMSapp = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\VeltetraSmsProc.exe";
+            string pocketCalSMSapp = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "\\VeltetraSmsProc.exe";
 			
 			bool bTest = false;
 

@@ -183,7 +183,7 @@ namespace DaldeTro
             IImagingFactory pImgFactory = (IImagingFactory)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("327ABDA8-072B-11D3-9D7B-0000F81EF32E")));
             // Skins live in a Skins folder beside the executable. The folder name comes from
             // MainForm.m_PathSkin, whose ending also chose the layout in SetVGAMode.
-            string pathimage = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\Skins\\" + MainForm.m_PathSkin;
+            string pathimage = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "\\Skins\\" + MainForm.m_PathSkin;
             // A failure in any of the nine loads goes to the catch below, which tells the user and
             // asks the application to exit.
             try

@@ -176,7 +176,7 @@ namespace DaldeTro
         /// </summary>
         public static Bitmap LoadBitmap(string skin, string name)
         {
-            string sImagePath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\Skins\\" + skin + "\\" + name;
+            string sImagePath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "/Skins/" + skin + "/" + name;
 
             if (File.Exists(sImagePath))
                 return new Bitmap(sImagePath);
@@ -190,7 +190,7 @@ namespace DaldeTro
         {
             // Reads ConfigFile.txt beside the program line by line through ParseKey. A missing
             // file is skipped without notice, and every MainForm value keeps its default.
-            string sFilename = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\ConfigFile.txt";
+            string sFilename = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "/ConfigFile.txt";
             if (File.Exists(sFilename))
             {
                 FileStream file = new FileStream(sFilename, FileMode.Open);
@@ -213,7 +213,7 @@ namespace DaldeTro
             // Loads language texts from the Languages file named by MainForm.m_FileLanguage,
             // through the same ParseKey switch, so such a file can also set colours or settings.
             // If the file is missing, nothing changes.
-            string sFilename = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\Languages\\" + MainForm.m_FileLanguage;
+            string sFilename = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "/Languages/" + MainForm.m_FileLanguage;
             if (File.Exists(sFilename))
             {
                 FileStream file = new FileStream(sFilename, FileMode.Open);
@@ -234,7 +234,7 @@ namespace DaldeTro
             // Loads colour values from Settings.txt in the current skin folder. m_PathSkin already
             // carries the resolution subfolder appended by ParseKey, so each resolution reads its
             // own settings file.
-            string sFilename = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\Skins\\" + MainForm.m_PathSkin + "\\Settings.txt";
+            string sFilename = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "/Skins/" + MainForm.m_PathSkin + "/Settings.txt";
             if (File.Exists(sFilename))
             {
                 FileStream file = new FileStream(sFilename, FileMode.Open);
@@ -591,13 +591,13 @@ namespace DaldeTro
                     // parsed, and CategoriesPanel.SetVGAMode later tests the WQVGA and WVGA
                     // endings.
                     if (MainForm.m_ScreenHeight == 320)
-                        keyValue = keyValue + "\\QVGA";
+                        keyValue = keyValue + "/QVGA";
                     else if (MainForm.m_ScreenHeight == 400)
-                        keyValue = keyValue + "\\WQVGA";
+                        keyValue = keyValue + "/WQVGA";
                     else if (MainForm.m_ScreenHeight == 640)
-                        keyValue = keyValue + "\\VGA";
+                        keyValue = keyValue + "/VGA";
                     else if (MainForm.m_ScreenHeight == 800)
-                        keyValue = keyValue + "\\WVGA";
+                        keyValue = keyValue + "/WVGA";
                     MainForm.m_PathSkin = keyValue; 
                     break;
                 case "resMainTextButtons":
@@ -748,7 +748,7 @@ namespace DaldeTro
         static public string LoadKey()
         {
             // Validation code used to check key
-            string sFilename = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\License.txt";
+            string sFilename = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "/License.txt";
             if (File.Exists(sFilename))
             {
                 FileStream file = new FileStream(sFilename, FileMode.Open);

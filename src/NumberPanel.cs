@@ -94,7 +94,7 @@ namespace DaldeTro
             Type imagingFactoryType = Type.GetTypeFromCLSID(new Guid("327ABDA8-072B-11D3-9D7B-0000F81EF32E"));
             IImagingFactory m_ImagingFactory = (IImagingFactory)Activator.CreateInstance(imagingFactoryType);
 
-            string strBaseDir = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase);
+            string strBaseDir = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
             string resDir = strBaseDir + "\\Skins\\" + MainForm.m_PathSkin;
 
             this.tb_Number.Location = new System.Drawing.Point(10 * MainForm.c_SCALE_TOVGA, 90 * MainForm.c_SCALE_TOVGA);

@@ -100,7 +100,7 @@ namespace DaldeTro
 
             IImagingFactory factory;
             factory = (IImagingFactory)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("327ABDA8-072B-11D3-9D7B-0000F81EF32E")));
-            string path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\Skins\\" + MainForm.m_PathSkin;
+            string path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) + "\\Skins\\" + MainForm.m_PathSkin;
             try
             {
                 factory.CreateImageFromFile(path + "\\options.bar.png", out m_OptionsBarImg);
@@ -317,8 +317,10 @@ namespace DaldeTro
 
             try
             {
-                String appPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\SetConfig.exe";
+                String appPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) + "/SetConfig.exe";
                 myProcess = Process.Start(appPath, "");
+                myProcess.EnableRaisingEvents = true;
+                myProcess.Exited += new EventHandler(ConfigProcess_Exited);
             }
             catch
             {
@@ -329,7 +331,7 @@ namespace DaldeTro
 
         void ConfigProcess_Exited(Object sender, EventArgs e)
         {
-            string path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\Settings.txt";
+            string path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) + "/Settings.txt";
             // Settings and resource strings are reloaded only when the file's creation time
             // differs from dt_LastWrite, and in this order.
             if (System.IO.File.GetCreationTime(path) != dt_LastWrite)

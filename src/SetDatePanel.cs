@@ -135,7 +135,7 @@ namespace DaldeTro
             // Creates the COM imaging factory from its class id. Skin images are read from the
             // Skins folder beside the executing assembly.
             IImagingFactory skinFactory = (IImagingFactory)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("327ABDA8-072B-11D3-9D7B-0000F81EF32E")));
-            string skinPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\Skins\\" + MainForm.m_PathSkin;
+            string skinPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "\\Skins\\" + MainForm.m_PathSkin;
             try
             {
                 skinFactory.CreateImageFromFile(skinPath + "\\save.button.png", out m_ImgSaveButtonUp);

@@ -90,72 +90,72 @@ Public Class MainForm
         ' Image and settings files are looked up beside the executable. A file that is missing
         ' leaves its bitmap field as Nothing, and any user of these public bitmaps must allow for
         ' that.
-        path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+        path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
 
         If path <> "" Then
             Dim filename As String
-            filename = path & "\bv_on.bmp"
+            filename = path & "/bv_on.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.imgBarraVerde = New Bitmap(filename)
             End If
 
-            filename = path & "\bg1_set.bmp"
+            filename = path & "/bg1_set.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bg1_set = New Bitmap(filename)
             End If
-            filename = path & "\bw1_set.bmp"
+            filename = path & "/bw1_set.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bw1_set = New Bitmap(filename)
             End If
-            filename = path & "\bw1_unset.bmp"
+            filename = path & "/bw1_unset.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bw1_unset = New Bitmap(filename)
             End If
 
-            filename = path & "\bg2_set.bmp"
+            filename = path & "/bg2_set.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bg2_set = New Bitmap(filename)
             End If
-            filename = path & "\bw2_set.bmp"
+            filename = path & "/bw2_set.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bw2_set = New Bitmap(filename)
             End If
-            filename = path & "\bw2_unset.bmp"
+            filename = path & "/bw2_unset.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bw2_unset = New Bitmap(filename)
             End If
 
-            filename = path & "\bg3_set.bmp"
+            filename = path & "/bg3_set.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bg3_set = New Bitmap(filename)
             End If
-            filename = path & "\bw3_set.bmp"
+            filename = path & "/bw3_set.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bw3_set = New Bitmap(filename)
             End If
-            filename = path & "\bw3_unset.bmp"
+            filename = path & "/bw3_unset.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bw3_unset = New Bitmap(filename)
             End If
 
-            filename = path & "\bg4_set.bmp"
+            filename = path & "/bg4_set.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bg4_set = New Bitmap(filename)
             End If
-            filename = path & "\bw4_set.bmp"
+            filename = path & "/bw4_set.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bw4_set = New Bitmap(filename)
             End If
-            filename = path & "\bw4_unset.bmp"
+            filename = path & "/bw4_unset.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.bw4_unset = New Bitmap(filename)
             End If
 
-            filename = path & "\chk_on.bmp"
+            filename = path & "/chk_on.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.chk_on = New Bitmap(filename)
             End If
-            filename = path & "\chk_off.bmp"
+            filename = path & "/chk_off.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.chk_off = New Bitmap(filename)
             End If
@@ -540,13 +540,13 @@ Public Class MainForm
         End If
 
         Dim path As String
-        path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+        path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
 
         If path <> "" Then
             Dim filename As String
             ' The normal bar image is restored only if bn_off.bmp exists. Otherwise the highlight
             ' stays.
-            filename = path & "\bn_off.bmp"
+            filename = path & "/bn_off.bmp"
             If System.IO.File.Exists(filename) Then
                 Me.pbDettagli.Image = New Bitmap(filename)
             End If
@@ -590,12 +590,12 @@ Public Class MainForm
     Private Sub LoadSettings()
 
         Dim path As String
-        path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+        path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
 
         If path <> "" Then
 
             Dim filename As String
-            filename = path & "\settings.txt"
+            filename = path & "/settings.txt"
 
             ' When the settings file exists, none of these defaults are applied. Any key missing
             ' from the file leaves its field as Nothing, and resHide stays False.
