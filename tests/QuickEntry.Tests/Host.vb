@@ -48,39 +48,36 @@ Module Host
         Return System.IO.File.ReadAllLines(filePath)
     End Function
 
-    ''' <summary>
-    ''' Runs action on the first open form of type T from a timer, so that it acts inside a modal
-    ''' dialog or message box that the code under test opens; returns what it recorded.
-    ''' </summary>
-    Function WhenOpen(Of T As Form)(action As Action(Of T)) As Timer
+    ''' <summary>Runs act on every open form from a timer, so it acts inside a modal dialog.</summary>
+    Private Function EachTick(act As Action(Of Timer, Form)) As Timer
         Dim timer As New Timer()
         timer.Interval = 100
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                       If TypeOf f Is T AndAlso f.Visible Then
-                                           timer.Stop()
-                                           action(CType(f, T))
-                                           Return
-                                       End If
+                                       act(timer, f)
                                    Next
                                End Sub
         timer.Start()
         Return timer
     End Function
 
+    ''' <summary>Runs action once on the first visible form of type T.</summary>
+    Function WhenOpen(Of T As Form)(action As Action(Of T)) As Timer
+        Return EachTick(Sub(timer, f)
+                            If TypeOf f Is T AndAlso f.Visible AndAlso timer.Enabled Then
+                                timer.Stop()
+                                action(CType(f, T))
+                            End If
+                        End Sub)
+    End Function
+
     ''' <summary>Closes message boxes as they open and records their texts.</summary>
     Function CloseBoxes(texts As List(Of String)) As Timer
-        Dim timer As New Timer()
-        timer.Interval = 100
-        AddHandler timer.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                       If f.GetType().Name.Contains("MessageBox") Then
-                                           texts.Add(CStr(f.GetType().GetField("msgbox_text", All).GetValue(f)))
-                                           f.Close()
-                                       End If
-                                   Next
-                               End Sub
-        timer.Start()
-        Return timer
+        Return EachTick(Sub(timer, f)
+                            If f.GetType().Name.Contains("MessageBox") Then
+                                texts.Add(CStr(f.GetType().GetField("msgbox_text", All).GetValue(f)))
+                                f.Close()
+                            End If
+                        End Sub)
     End Function
 End Module
