@@ -34,12 +34,10 @@ namespace Microsoft.WindowsMobile.PocketOutlook.MessageInterception
 
     public class MessageInterceptor
     {
-        public InterceptionAction InterceptionAction;
         public MessageCondition MessageCondition;
 
         public MessageInterceptor(InterceptionAction action, bool useFormThread)
         {
-            InterceptionAction = action;
         }
 
         public void EnableApplicationLauncher(string applicationId, string applicationPath)

@@ -41,11 +41,10 @@ namespace Microsoft.WindowsMobile.PocketOutlook
         }
     }
 
-    public class OutlookSession : IDisposable
+    public class OutlookSession
     {
         public AppointmentFolder Appointments = new AppointmentFolder();
         public ContactFolder Contacts = new ContactFolder();
-        public void Dispose() { }
     }
 
     public class AppointmentFolder
