@@ -98,9 +98,9 @@ namespace DaldeTro
             k_ContactList.BeginUpdate();
             // The loader runs off the UI thread so the panel can keep painting its animation; it
             // hands each contact back to the UI thread through Invoke.
-            // Invoke needs the list's window handle, which would otherwise exist only once this
-            // panel is added to the form, after the loader may already have reached it.
-            IntPtr listHandle = k_ContactList.Handle;
+            // Invoke needs a window handle on the list or a parent; the panel's own handle is made
+            // here, before the loader may reach it, so the list's window is created inside it.
+            IntPtr panelHandle = this.Handle;
             backThread = new System.Threading.Thread(PopulateContactList);
             backThread.Start();
 

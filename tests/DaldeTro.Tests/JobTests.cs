@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.Globalization;
 using System.IO;
 using System.Runtime.Serialization;
@@ -224,6 +225,8 @@ namespace DaldeTro.Tests
             Host.WaitFor(() => Host.Get<bool>(MainForm.formContacts, "m_bContactLoaded"));
             Host.Paint(MainForm.formContacts);
             KContactControl list = Host.Get<KContactControl>(typeof(ContactsPanel), "k_ContactList");
+            // The list's window must sit inside the panel's on the screen, not parked outside it.
+            Assert.Equal(MainForm.formContacts.PointToScreen(list.Location), list.PointToScreen(Point.Empty));
             Host.Paint(list);
             return list;
         }
