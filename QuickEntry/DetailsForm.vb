@@ -205,7 +205,7 @@ Public Class DetailsForm
         gz.DrawString(lbRicorrenza, Font, BackBrush, lbTitolo_X, lbOffset_Y + 21)
         ' 37 + 380 = 417, which places the alarm caption just above the check box row at y 468.
         gz.DrawString(lbAllarme, Font, BackBrush, lbTitolo_X, lbOffset_Y + 380)
-
+        Font.Dispose()
 
         Font = New Font("HelveticaNeue LT 35 Thin", 15, Drawing.FontStyle.Regular)
         Dim mysize = gz.MeasureString(lbTitolo, Font)
@@ -213,6 +213,8 @@ Public Class DetailsForm
 
         'cerco il centro dello schermo
         gz.DrawString(lbTitolo, Font, BackBrush, 240 - mysize.Width / 2, 7)
+        Font.Dispose()
+        BackBrush.Dispose()
 
     End Sub
 
@@ -252,6 +254,8 @@ Public Class DetailsForm
         ' The label is read again on every paint, so it always shows the current MainForm
         ' resource.
         gz.DrawString(lbUnaVolta, Font, BackBrush, lbCampi_X, lbIntervallo_Y)
+        Font.Dispose()
+        BackBrush.Dispose()
     End Sub
 
     Private Sub pbOpt2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pbOpt2.MouseDown
@@ -287,6 +291,8 @@ Public Class DetailsForm
         ' mostro la scelta: WEEKLY (settimanalmente)
         lbOgniSettimana = MainForm.resWeekly
         gz.DrawString(lbOgniSettimana, Font, BackBrush, lbCampi_X, lbIntervallo_Y)
+        Font.Dispose()
+        BackBrush.Dispose()
 
     End Sub
 
@@ -321,6 +327,8 @@ Public Class DetailsForm
         lbOgniMese = MainForm.resMonthly + " " + MainForm.Giorno.ToString
         ' This shows the Giorno value that the monthly rule will use as DayOfMonth.
         gz.DrawString(lbOgniMese, Font, BackBrush, lbCampi_X, lbIntervallo_Y)
+        Font.Dispose()
+        BackBrush.Dispose()
     End Sub
 
     Private Sub pbOpt4_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pbOpt4.MouseDown
@@ -353,6 +361,8 @@ Public Class DetailsForm
         ' mostro la scelta: lbOgniAnno (Agosto ogni anno, etc..)
         lbOgniAnno = MainForm.resYearly + " " + MainForm.Giorno.ToString + " " + MainForm.MeseTestoSingolo
         gz.DrawString(lbOgniAnno, Font, BackBrush, lbCampi_X, lbIntervallo_Y)
+        Font.Dispose()
+        BackBrush.Dispose()
     End Sub
 
 

@@ -183,6 +183,11 @@ Public Class MainForm
             MessageBox.Show(resMsgSubject, "GecoNewCal")
             Exit Sub
         End If
+        ' A day that the month does not have, such as 31 April, saves nothing and keeps the form
+        ' open.
+        If Me.Giorno > DateTime.DaysInMonth(Me.Anno, Me.Mese + 1) Then
+            Exit Sub
+        End If
 
         Dim session As New OutlookSession()
         Dim app As Appointment
@@ -527,7 +532,11 @@ Public Class MainForm
 
     Private Sub pbDettagli_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pbDettagli.MouseUp
 
-        DetailsForm.ShowDialog()
+        ' The details build the start date too, so a day that the month does not have keeps them
+        ' closed.
+        If Me.Giorno <= DateTime.DaysInMonth(Me.Anno, Me.Mese + 1) Then
+            DetailsForm.ShowDialog()
+        End If
 
         ' setDetailsOK is only reset at load, so once it is True, every later return from the
         ' dialog also closes or hides the form.
@@ -565,10 +574,14 @@ Public Class MainForm
         ' Text is drawn over the bar image at fixed offsets, so a longer label is not wrapped or
         ' clipped to fit.
         g.DrawString(Me.resDetails, font, brush, 25.0F, 2.0F)
+        font.Dispose()
+        brush.Dispose()
 
         font = New Font("Tahoma", 7, FontStyle.Regular)
         brush = New SolidBrush(Color.Silver)
         g.DrawString(Me.resDescrDetails, font, brush, 25.0F, 32.0F)
+        font.Dispose()
+        brush.Dispose()
 
     End Sub
 
@@ -584,6 +597,8 @@ Public Class MainForm
         ' 240 is half the 480-pixel form width, so the title is centred. A 200-pixel-wide title
         ' starts at x = 140.
         g.DrawString(Me.Titolo, font, brush, 240.0F - dimStringa.Width / 2, 7.0F)
+        font.Dispose()
+        brush.Dispose()
 
     End Sub
 
@@ -603,13 +618,16 @@ Public Class MainForm
                 Dim objReader As System.IO.StreamReader = System.IO.File.OpenText(filename)
                 Dim record As Object
 
-                While objReader.Peek() >= 0
-                    record = objReader.ReadLine()
-                    If record <> "" Then
-                        Me.ParseKeys(record)
-                    End If
-                End While
-                objReader.Close()
+                Try
+                    While objReader.Peek() >= 0
+                        record = objReader.ReadLine()
+                        If record <> "" Then
+                            Me.ParseKeys(record)
+                        End If
+                    End While
+                Finally
+                    objReader.Close()
+                End Try
             Else
                 Me.resHide = False
                 Me.resOkButton = "Ok"
@@ -668,6 +686,9 @@ Public Class MainForm
                 keyName = keyName & [record](i)
             End If
         Next
+
+        ' A line without an equal sign holds no key and is skipped.
+        If i = [record].Length Then Return
 
         ' Retrieve the substring that follows the equal sign and parse and load its value
         keyValue = LoadKeyValue([record].Substring(i + 1))

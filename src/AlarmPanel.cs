@@ -177,7 +177,7 @@ namespace DaldeTro
                 a.CreateImageFromFile(AppPicPath + "\\button.bar.over.png", out m_ImgRadioPressed);
                 a.CreateImageFromFile(AppPicPath + "\\icon.alarm.png", out m_ImgRadioIcon);
                 a.CreateImageFromFile(AppPicPath + "\\radio.selected.png", out m_ImgRadio_ON);
-                a.CreateImageFromFile(AppPicPath + "\\radio.selected.png", out m_ImgRadio_OFF);
+                a.CreateImageFromFile(AppPicPath + "\\radio.unselected.png", out m_ImgRadio_OFF);
                 a.CreateImageFromFile(AppPicPath + "\\save.button.png", out m_ImgSaveButtonUp);
                 a.CreateImageFromFile(AppPicPath + "\\save.button.over.png", out m_ImgSaveButtonDown);
                 a.CreateImageFromFile(AppPicPath + "\\cancel.button.png", out m_ImgCancelButtonUp);

@@ -208,7 +208,7 @@ namespace DaldeTro
                 imgFactory.CreateImageFromFile(sImagePath + "\\button.bar.over.png", out m_ImgRadioPressed);
                 imgFactory.CreateImageFromFile(sImagePath + "\\icon.categories.png", out m_ImgRadioIcon);
                 imgFactory.CreateImageFromFile(sImagePath + "\\radio.selected.png", out m_ImgRadio_ON);
-                imgFactory.CreateImageFromFile(sImagePath + "\\radio.selected.png", out m_ImgRadio_OFF);
+                imgFactory.CreateImageFromFile(sImagePath + "\\radio.unselected.png", out m_ImgRadio_OFF);
 
                 imgFactory.CreateImageFromFile(sImagePath + "\\save.button.png", out m_ImgSaveButtonUp);
                 imgFactory.CreateImageFromFile(sImagePath + "\\save.button.over.png", out m_ImgSaveButtonDown);

@@ -266,7 +266,10 @@ namespace DaldeTro
                 format.Alignment = StringAlignment.Center;
                 format.LineAlignment = StringAlignment.Near;
                 Rectangle rect = new Rectangle(c_POS_ROLL_X, c_POS_ROLL_Y + 20, c_DIM_ROLL_X, 40);
-                m_backBuffer.DrawString("Loading...", new Font("Tahoma", 10f, FontStyle.Regular), new SolidBrush(Color.LightGray), rect, format);
+                Font loadingFont = new Font("Tahoma", 10f, FontStyle.Regular);
+                m_backBuffer.DrawString("Loading...", loadingFont, Brushes.LightGray, rect, format);
+                loadingFont.Dispose();
+                format.Dispose();
                 m_WaitTimer.Enabled = true;
                 DrawAnimation(m_backBuffer);
             }
@@ -303,15 +306,15 @@ namespace DaldeTro
             r *= MainForm.c_SCALE_TOVGA;
             x = (int)((c_POS_ROLL_X + c_DIM_ROLL_X) / 2 + z * CosValue[m_FramePosition]);
             y = (int)(c_POS_ROLL_Y + (60 * MainForm.c_SCALE_TOVGA) + z * SinValue[m_FramePosition]);
-            gx.FillEllipse(new SolidBrush(Color.DarkGray), x, y, r, r);
+            gx.FillEllipse(Brushes.DarkGray, x, y, r, r);
 
             x = (int)((c_POS_ROLL_X + c_DIM_ROLL_X) / 2 + z * CosValue[m_FramePosition + 1]);
             y = (int)(c_POS_ROLL_Y + (60 * MainForm.c_SCALE_TOVGA) + z * SinValue[m_FramePosition + 1]);
-            gx.FillEllipse(new SolidBrush(Color.LightGray), x, y, r, r);
+            gx.FillEllipse(Brushes.LightGray, x, y, r, r);
 
             x = (int)((c_POS_ROLL_X + c_DIM_ROLL_X) / 2 + z * CosValue[m_FramePosition + 2]);
             y = (int)(c_POS_ROLL_Y + (60 * MainForm.c_SCALE_TOVGA) + z * SinValue[m_FramePosition + 2]);
-            gx.FillEllipse(new SolidBrush(Color.White), x, y, r, r);
+            gx.FillEllipse(Brushes.White, x, y, r, r);
 
             m_FramePosition++;
 
@@ -460,6 +463,8 @@ namespace DaldeTro
             }
             catch (SmsException ex)
             {
+                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default;
+                System.Windows.Forms.Cursor.Hide();
                 msgSent = ex.Message;
             }
 

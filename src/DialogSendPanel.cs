@@ -161,6 +161,8 @@ namespace DaldeTro
 			// TextToShow is set by the caller before the panel is shown; it is centred
 			// horizontally and aligned to the top of the text area.
 			e.Graphics.DrawString(TextToShow, big1, sb, rMessage, m_stringFormat);
+			big1.Dispose();
+			sb.Dispose();
 
 			// Draw Close Button
 			ab_CloseButton.Render(e.Graphics);

@@ -205,10 +205,13 @@ namespace DaldeTro
 
         protected override void Dispose(bool disposing)
         {
-            // The back buffer is released and the timer stopped so no further ticks call
-            // Invalidate on a disposed control.
+            // The back buffer and background are released and the timer stopped so no further
+            // ticks call Invalidate on a disposed control.
             CleanupBackBuffer();            
             m_timer.Enabled = false;            
+            m_timer.Dispose();
+            if (m_backgroundImg != null)
+                m_backgroundImg.Dispose();
             base.Dispose(disposing);
         }
         
@@ -400,7 +403,7 @@ namespace DaldeTro
             // directly.
             if( !this.Capture && m_velocity != 0 )
             {
-                // Velocities at or below StepVelocity no longer move the list.
+                // Velocities at or below StepVelocity no longer move the list and end the fling.
                 if( Math.Abs( m_velocity ) > StepVelocity )
                 {
                     m_yOffset += m_velocity;
@@ -417,9 +420,12 @@ namespace DaldeTro
                             m_velocity -= StepVelocity;
                     }
                 }
+                else
+                    m_velocity = 0;
                 base.Invalidate();
             }
-            // The timer stops once velocity is zero, which ClipScrollPosition or a tap sets.
+            // The timer stops once velocity is zero, which ClipScrollPosition, a tap or the end of
+            // the fling sets.
             if( m_velocity == 0 )
                 m_timer.Enabled = false;
         }
@@ -555,19 +561,21 @@ namespace DaldeTro
                 (yDim + 1) * ScaleToVGA);
             
             // Bar background is 15 scaled pixels wide along the right edge.
-            gx.FillRectangle(new SolidBrush(ScrollBarColor), drawArea);
+            SolidBrush barBrush = new SolidBrush(ScrollBarColor);
+            Pen barPen = new Pen(ScrollBarColor);
+            gx.FillRectangle(barBrush, drawArea);
 
             // Lines sit one pixel above and at the bottom edge of the filled area, inset one
             // scaled pixel on the left and two pixels on the right.
             gx.DrawLine(
-                new Pen(ScrollBarColor),
+                barPen,
                 drawArea.Left + (1 * ScaleToVGA),
                 drawArea.Top - 1,
                 drawArea.Right - 2,
                 drawArea.Top - 1);
 
             gx.DrawLine(
-                new Pen(ScrollBarColor),
+                barPen,
                 drawArea.Left + (1 * ScaleToVGA),
                 drawArea.Bottom ,
                 drawArea.Right - 2,
@@ -576,6 +584,7 @@ namespace DaldeTro
             StringFormat drawFormat = new StringFormat();
             
             drawFormat.Alignment = StringAlignment.Center;
+            Font letterFont = new Font("Tahoma", fontHeight, FontStyle.Bold);
 
             for (int i = 0; i < 26; i++)
             {
@@ -589,11 +598,15 @@ namespace DaldeTro
                     (fontHeight + 3) * ScaleToVGA);
             
                 gx.DrawString(Convert.ToString(letters[i]),
-                    new Font("Tahoma",fontHeight,FontStyle.Bold),
-                    new SolidBrush(Color.Black),
+                    letterFont,
+                    Brushes.Black,
                     rectDraw,
                     drawFormat);
             }
+            letterFont.Dispose();
+            drawFormat.Dispose();
+            barPen.Dispose();
+            barBrush.Dispose();
         }
 
         #endregion
@@ -716,7 +729,8 @@ namespace DaldeTro
                     m_selectedItem = m_items[m_selectedIndex];
                     m_selectedItem.Selected = true;
                     // Reports the tapped row's Text, which for KContactItem is its phone number.
-                    this.OnPickContact(m_selectedItem.Text);
+                    if (this.OnPickContact != null)
+                        this.OnPickContact(m_selectedItem.Text);
                     // A tap cancels any remaining fling.
                     m_velocity = 0;
                 }
@@ -783,7 +797,10 @@ namespace DaldeTro
 
         public void SetBackBitmap(Bitmap b)
         {
+            // The buffer's Graphics must draw into the new bitmap, not the one released here.
+            CleanupBackBuffer();
             m_backBufferBitmap = b;
+            m_backBuffer = System.Drawing.Graphics.FromImage(m_backBufferBitmap);
         }
         
         private Rectangle ItemBounds( int index )
@@ -860,7 +877,8 @@ namespace DaldeTro
             string AppPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
             string sFilename = AppPath + "/Skins/" + MainForm.m_PathSkin + "/null.contact.picture.png";
             
-            // A missing placeholder image leaves m_NullContactPicture null.
+            // A missing placeholder image leaves m_NullContactPicture null, and Render then draws
+            // no picture.
             try
             {
                 m_NullContactPicture = new Bitmap(sFilename);
@@ -953,10 +971,11 @@ namespace DaldeTro
                 Rectangle rectCopy = MyTool.AdjustPictureSize(m_ContactPicture, pictureWidth, pictureHeight);
                 g.DrawImage(m_ContactPicture, rectDraw, rectCopy, GraphicsUnit.Pixel);
             }
-            else
+            else if (m_NullContactPicture != null)
             {
                 Rectangle rectDraw = new Rectangle(bounds.Left, bounds.Top + 1, pictureWidth, pictureHeight);
-                // Without a photo, the whole placeholder image is scaled into the same box.
+                // Without a photo, the whole placeholder image, when it loaded, is scaled into the
+                // same box.
                 Rectangle rectCopy = new Rectangle(0, 0, m_NullContactPicture.Width, m_NullContactPicture.Height);
                 g.DrawImage(m_NullContactPicture, rectDraw, rectCopy, GraphicsUnit.Pixel);
             }

@@ -65,6 +65,7 @@ namespace DaldeTro
             // reaches the disposed buffer.
             CleanupBackBuffer();
             m_timer.Enabled = false;
+            m_timer.Dispose();
             base.Dispose(disposing);
         }
         public event EventHandler SelectedItemChanged;
@@ -189,7 +190,8 @@ namespace DaldeTro
             // SetIndex(2).
             int idx = FindIndex((m_itemHeight * 3));
             ListIndex = idx - 2;
-            OnPick("");
+            if (OnPick != null)
+                OnPick("");
         }
 
         //
@@ -201,10 +203,10 @@ namespace DaldeTro
         {
             // Motion runs only after release; while the finger is down OnMouseMove moves the list
             // itself.
-            if (!this.Capture && (m_velocity != 0))
+            if (!this.Capture)
             {
-                // Above the step speed the list glides; at or below it the brake takes over and
-                // snaps to a row.
+                // Above the step speed the list glides; at or below it, zero included, the brake
+                // takes over and snaps to a row.
                 if (Math.Abs(m_velocity) > this.StepVelocity)
                 {
                     m_yOffset += m_velocity;
@@ -295,12 +297,13 @@ namespace DaldeTro
 
         /// <summary>
         /// Keeps the offset between 0 and the point where the last row meets the bottom of the
-        /// window, e.g. 20 rows of 60 pixels in 300 allow up to 900. Hitting either end, even
-        /// mid-drag, stops all motion and reports via UpdateIndex.
+        /// window, e.g. 20 rows of 60 pixels in 300 allow up to 900; a list no taller than the
+        /// window stays at 0. Hitting either end, even mid-drag, stops all motion and reports via
+        /// UpdateIndex.
         /// </summary>
         private void ClipScrollPosition ()
         {
-            if (m_yOffset < 0)
+            if (m_yOffset < 0 || m_items.Count * m_itemHeight <= m_Bounds.Height)
             {
                 m_yOffset       = 0;
                 m_velocity      = 0;
@@ -416,7 +419,8 @@ namespace DaldeTro
                 // user clicked on item
                 int clickedIndex = FindIndex (e.Y);
 
-                if (clickedIndex != m_selectedIndex)
+                // A tap below the last row selects nothing.
+                if (clickedIndex != m_selectedIndex && clickedIndex < m_items.Count)
                 {
                     if (m_selectedItem != null)
                     {
@@ -499,7 +503,10 @@ namespace DaldeTro
         }
         public void SetBackBitmap(Bitmap b)
         {
-            m_backBufferBitmap = b;
+            // The buffer's Graphics must draw into the new bitmap, not the one released here.
+            CleanupBackBuffer ();
+            m_backBufferBitmap  = b;
+            m_backBuffer        = Graphics.FromImage(m_backBufferBitmap);
         }
         private Rectangle ItemBounds (int index)
         {

@@ -62,7 +62,7 @@ namespace DaldeTro
                     }
                     else
                     {
-                        g.DrawString(m_text, m_parent.Font, new SolidBrush(Color.Gray), bounds, m_stringFormat);
+                        g.DrawString(m_text, m_parent.Font, Brushes.Gray, bounds, m_stringFormat);
 
                     }
                 }

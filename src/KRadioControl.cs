@@ -259,8 +259,8 @@ namespace DaldeTro
 		/// <summary>
 		/// Fling step: while the finger is up, the list moves by m_velocity each tick, and every
 		/// tenth tick the speed drops by StepVelocity. With a speed of 10 and a step of 1, it moves
-		/// 10 px per tick for ten ticks, then 9, and so on. Movement stops once the speed is no
-		/// more than StepVelocity, and the timer is turned off when the speed is zero.
+		/// 10 px per tick for ten ticks, then 9, and so on. Once the speed is no more than
+		/// StepVelocity it is set to zero, which stops the movement and turns the timer off.
 		/// </summary>
 		private void m_timer_Tick(object sender, EventArgs e)
 		{
@@ -283,6 +283,10 @@ namespace DaldeTro
 						}
 					}
 				}
+				else
+				{
+					m_velocity = 0;
+				}
 
 				base.Invalidate();
 			}
@@ -298,11 +302,12 @@ namespace DaldeTro
 		#region Private Methods
 
 		/// <summary>
-		/// Clamps the offset; reaching either end also stops any fling.
+		/// Clamps the offset; reaching either end also stops any fling. A list no taller than the
+		/// viewport stays at 0.
 		/// </summary>
 		private void ClipScrollPosition()
 		{
-			if (m_yOffset < 0)
+			if (m_yOffset < 0 || (m_items.Count * m_itemHeight) <= m_Bounds.Height)
 			{
 				m_yOffset = 0;
 				m_velocity = 0;
@@ -406,9 +411,13 @@ namespace DaldeTro
 			height = (int)((m_Bounds.Height - 15 * ScaleToVGA) * scale);
 			top = m_Bounds.Top + 5 * ScaleToVGA + (int)(m_yOffset * scale);
 			Rectangle rect2 = new Rectangle(m_Bounds.Right - 5 * ScaleToVGA, top, 5 * ScaleToVGA, height);
-			gx.FillRectangle(new SolidBrush(ScrollBarColor), rect2);
-			gx.DrawLine(new Pen(ScrollBarColor), rect2.Left + ScaleToVGA, rect2.Top - 1, rect2.Right - 2, rect2.Top - 1);
-			gx.DrawLine(new Pen(ScrollBarColor), rect2.Left + ScaleToVGA, rect2.Bottom, rect2.Right - 2, rect2.Bottom);
+			using (SolidBrush brush = new SolidBrush(ScrollBarColor))
+			using (Pen pen = new Pen(ScrollBarColor))
+			{
+				gx.FillRectangle(brush, rect2);
+				gx.DrawLine(pen, rect2.Left + ScaleToVGA, rect2.Top - 1, rect2.Right - 2, rect2.Top - 1);
+				gx.DrawLine(pen, rect2.Left + ScaleToVGA, rect2.Bottom, rect2.Right - 2, rect2.Bottom);
+			}
 		}
 
 		/// <summary>
@@ -467,15 +476,19 @@ namespace DaldeTro
 
 			if (Math.Abs(e.Y - m_mouseDownY) < m_itemHeight / 2)
 			{
-				m_selectedIndex = FindIndex(e.Y);
-				if (m_selectedItem != null)
+				// A tap below the last item selects nothing.
+				if (FindIndex(e.Y) < m_items.Count)
 				{
-					m_selectedItem.Selected = false;
+					m_selectedIndex = FindIndex(e.Y);
+					if (m_selectedItem != null)
+					{
+						m_selectedItem.Selected = false;
+					}
+					m_selectedItem = m_items[m_selectedIndex];
+					m_selectedItem.Selected = true;
+					if (OnPickField != null)
+						OnPickField(m_selectedIndex);
 				}
-				m_selectedItem = m_items[m_selectedIndex];
-				m_selectedItem.Selected = true;
-				if (OnPickField != null)
-					OnPickField(m_selectedIndex);
 
 				m_velocity = 0;
 			}
@@ -538,12 +551,14 @@ namespace DaldeTro
 		}
 
 		/// <summary>
-		/// Replaces the bitmap that OnPaint copies to the screen; m_backBuffer still draws into the
-		/// bitmap it was created from.
+		/// Replaces the bitmap that OnPaint draws into and copies to the screen, releasing the old
+		/// one.
 		/// </summary>
 		public void SetBackBitmap(Bitmap b)
 		{
+			CleanupBackBuffer();
 			m_backBufferBitmap = b;
+			m_backBuffer = Graphics.FromImage(m_backBufferBitmap);
 		}
 
 		/// <summary>
@@ -560,7 +575,7 @@ namespace DaldeTro
 		}
 		/// <summary>
 		/// Inverse of ItemBounds: y 20 with an offset of 100 gives (20 + 100) / 60 = 2. The result
-		/// is not checked against Count.
+		/// is not checked against Count; OnMouseUp does that.
 		/// </summary>
 		private int FindIndex(int y)
 		{

@@ -601,8 +601,8 @@ namespace DaldeTro
             m_ImgInputBox.Draw(hdc, ref rcDest, IntPtr.Zero);
 
             m_backBuffer.ReleaseHdc(hdc);
-
-           
+            myFont.Dispose();
+            solidTextBrush.Dispose();
             
             // The buttons are drawn after the input box images, so they sit on top of them.
             foreach (MyTransparentButton ctrl in ButtonContainer)
@@ -673,6 +673,11 @@ namespace DaldeTro
                 }
                 else
                 {
+                    // A press dragged off Cancel also stops its hold timer.
+                    if (ctrl.SetType == MyTransparentButton.ButtonType.Cancel)
+                    {
+                        m_HoldTimer.Enabled = false;
+                    }
                     ctrl.Pressed = false;
                     this.Invalidate();
                 }

@@ -102,7 +102,7 @@ namespace DaldeTro
         /// pass. Every coordinate is multiplied by ToVGA. A title measured wider than the box is
         /// split into two lines at its first space, with the rest, including any later spaces, on
         /// the second line. Otherwise the title is drawn once, centred both ways in a box 35 units
-        /// high. A new Tahoma 11 bold font and new brushes are made on each call.
+        /// high. A new Tahoma 11 bold font is made and released on each call.
         /// </summary>
         public static void ShowPanelTitle(Graphics gx, string title, int ToVGA)
         {
@@ -134,7 +134,7 @@ namespace DaldeTro
 
                 // Rendering string upper
                 Rectangle rectText = new Rectangle(63 * ToVGA, 4 * ToVGA, 140 * ToVGA, 20 * ToVGA);
-                SolidBrush shadowText = new SolidBrush(Color.Black);
+                Brush shadowText = Brushes.Black;
                 gx.DrawString(FstPart, fontTitle, shadowText, rectText, shortTextFormat);
 
                 // Rendering string lower
@@ -143,7 +143,7 @@ namespace DaldeTro
 
                 // Rendering string upper
                 rectText = new Rectangle(62 * ToVGA, 3 * ToVGA, 140 * ToVGA, 20 * ToVGA);
-                SolidBrush centerText = new SolidBrush(Color.White);
+                Brush centerText = Brushes.White;
                 gx.DrawString(FstPart, fontTitle, centerText, rectText, shortTextFormat);
 
                 // Rendering string lower
@@ -158,14 +158,15 @@ namespace DaldeTro
 
                 // Rendering shadow string
                 Rectangle rectText = new Rectangle(63 * ToVGA, 4 * ToVGA, 140 * ToVGA, 35 * ToVGA);
-                SolidBrush shadowText = new SolidBrush(Color.Black);
+                Brush shadowText = Brushes.Black;
                 gx.DrawString(title, fontTitle, shadowText, rectText, shortTextFormat);
 
                 // Rendering centered string
                 rectText.Offset(-1 * ToVGA, -1 * ToVGA);
-                SolidBrush centerText = new SolidBrush(Color.White);
+                Brush centerText = Brushes.White;
                 gx.DrawString(title, fontTitle, centerText, rectText, shortTextFormat);
             }
+            fontTitle.Dispose();
         }
 
 
@@ -195,15 +196,22 @@ namespace DaldeTro
             {
                 FileStream file = new FileStream(sFilename, FileMode.Open);
                 TextReader fTex = new StreamReader(file);
-                // Peek returns -1 at the end of the stream, so the loop stops after the last line.
-                while (fTex.Peek() >= 0)
+                try
                 {
-                    string line = fTex.ReadLine();
-                    if (line != null)
-                        ParseKey(line);
+                    // Peek returns -1 at the end of the stream, so the loop stops after the last
+                    // line.
+                    while (fTex.Peek() >= 0)
+                    {
+                        string line = fTex.ReadLine();
+                        if (line != null)
+                            ParseKey(line);
+                    }
                 }
-                // Closing the reader also closes the underlying FileStream.
-                fTex.Close();
+                finally
+                {
+                    // Closing the reader also closes the underlying FileStream.
+                    fTex.Close();
+                }
             }
         }
 
@@ -218,13 +226,19 @@ namespace DaldeTro
             {
                 FileStream file = new FileStream(sFilename, FileMode.Open);
                 TextReader fTex = new StreamReader(file);
-                while (fTex.Peek() >= 0)
+                try
                 {
-                    string line = fTex.ReadLine();
-                    if (line != null)
-                        ParseKey(line);
+                    while (fTex.Peek() >= 0)
+                    {
+                        string line = fTex.ReadLine();
+                        if (line != null)
+                            ParseKey(line);
+                    }
                 }
-                fTex.Close();
+                finally
+                {
+                    fTex.Close();
+                }
             }
         }
 
@@ -239,13 +253,19 @@ namespace DaldeTro
             {
                 FileStream file = new FileStream(sFilename, FileMode.Open);
                 TextReader fTex = new StreamReader(file);
-                while (fTex.Peek() >= 0)
+                try
                 {
-                    string line = fTex.ReadLine();
-                    if (line != null)
-                        ParseKey(line);
+                    while (fTex.Peek() >= 0)
+                    {
+                        string line = fTex.ReadLine();
+                        if (line != null)
+                            ParseKey(line);
+                    }
                 }
-                fTex.Close();
+                finally
+                {
+                    fTex.Close();
+                }
             }
         }
 
@@ -298,7 +318,7 @@ namespace DaldeTro
         /// </summary>
         static string LoadKeyValue(string subRecord)
         {
-            string tmpString = null;
+            string tmpString = "";
             for (int i = 0; i < subRecord.Length; i++)
             {
                 if (subRecord[i] != '\"')
@@ -310,9 +330,10 @@ namespace DaldeTro
 
         static void ParseKey(string record)
         {
-            // Handles one line of the form name = value; lines that are empty or start with '#' or
-            // a space are ignored. The name is every character before the first '=', with spaces
-            // removed, and the value is the rest after it, passed through LoadKeyValue. Unknown
+            // Handles one line of the form name = value; lines that are empty, start with '#' or
+            // a space, or hold no '=' are ignored. The name is every character before the first
+            // '=', with spaces removed, and the value is the rest after it, passed through
+            // LoadKeyValue, which makes an empty value an empty string. Unknown
             // names are ignored, names are case-sensitive, and a repeated name overwrites the
             // earlier value. Example: resCategory3 = "Work" stores Work at
             // MainForm.m_CategoriesValue[2].
@@ -328,6 +349,7 @@ namespace DaldeTro
                 if (record[i] == '=') break;
                 if (record[i] != ' ') keyName += record[i];
             }
+            if (i == record.Length) return;
             // Substring starts one character past the '=' found by the loop above.
             keyValue = LoadKeyValue(record.Substring(i + 1));
 

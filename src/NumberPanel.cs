@@ -82,7 +82,7 @@ namespace DaldeTro
             this.Location = new Point(0, 0);
             this.Name = "NumberForm";
             m_ImgNormal = MyTool.LoadBitmap(MainForm.m_PathSkin, "button.number.png");
-            m_ImgPressed = MyTool.LoadBitmap(MainForm.m_PathSkin, "button.number.png");
+            m_ImgPressed = MyTool.LoadBitmap(MainForm.m_PathSkin, "button.number.over.png");
             m_BackImage = MyTool.LoadBitmap(MainForm.m_PathSkin, "bg.alpha.jpg");
 
             backBuffer = new Bitmap(

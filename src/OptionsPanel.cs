@@ -230,6 +230,9 @@ namespace DaldeTro
                 // centred in both directions.
                 Rectangle rc = new Rectangle(10 * MainForm.c_SCALE_TOVGA, 35 * MainForm.c_SCALE_TOVGA, 220 * MainForm.c_SCALE_TOVGA, 25 * MainForm.c_SCALE_TOVGA);
                 e.Graphics.DrawString(MainForm.m_TextOptions, titlefont, titlebrush, rc, sf);
+                titlefont.Dispose();
+                titlebrush.Dispose();
+                sf.Dispose();
             }
             finally
             {

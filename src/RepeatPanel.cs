@@ -139,7 +139,7 @@ namespace DaldeTro
                 imgFactory.CreateImageFromFile(m_skinPath + @"\button.bar.over.png", out m_ImgRadioPressed);
                 imgFactory.CreateImageFromFile(m_skinPath + @"\icon.repeat.png", out m_ImgRadioIcon);
                 imgFactory.CreateImageFromFile(m_skinPath + @"\radio.selected.png", out m_ImgRadio_ON);
-                imgFactory.CreateImageFromFile(m_skinPath + @"\radio.selected.png", out m_ImgRadio_OFF);
+                imgFactory.CreateImageFromFile(m_skinPath + @"\radio.unselected.png", out m_ImgRadio_OFF);
                 imgFactory.CreateImageFromFile(m_skinPath + @"\save.button.png", out m_ImgSaveButtonUp);
                 imgFactory.CreateImageFromFile(m_skinPath + @"\save.button.over.png", out m_ImgSaveButtonDown);
                 imgFactory.CreateImageFromFile(m_skinPath + @"\cancel.button.png", out m_ImgCancelButtonUp);

@@ -27,6 +27,12 @@ namespace DaldeTro
         /// </summary>
         private string m_PreviousTimeParam;
         /// <summary>
+        /// The all-day flag and the date and time texts, shared and on the main panel's item, as
+        /// they were when the panel opened; Cancel puts them back.
+        /// </summary>
+        private bool m_OpenAllDay;
+        private string[] m_OpenTexts;
+        /// <summary>
         /// Set by the year buttons and cleared by Save and Cancel. While it is true, a pick does
         /// not overwrite m_TempYear with the inferred year.
         /// </summary>
@@ -501,6 +507,8 @@ namespace DaldeTro
 
             MyTool.ShowPanelTitle(m_backBuffer, MainForm.m_DateTimeTitle, MainForm.c_SCALE_TOVGA);
 
+            m_font.Dispose();
+            m_FontBrush.Dispose();
             m_font = new Font("Tahoma", 10, FontStyle.Bold);
             m_FontBrush = new SolidBrush(MyTool.ArrayValueToColor(MainForm.resDateTextDescriptions));
 
@@ -524,6 +532,8 @@ namespace DaldeTro
             // Draws the year over the year image, offset 2 base units down and scaled for VGA.
             m_backBuffer.DrawString(Convert.ToString(m_TempYear), m_font, m_FontBrush, c_POS_TEXTYEAR_X, c_IMAGE_YEAR_POS_Y + (2 * MainForm.c_SCALE_TOVGA));
 
+            m_font.Dispose();
+            m_FontBrush.Dispose();
             m_font = new Font("Tahoma", 10, FontStyle.Regular);
             m_FontBrush = new SolidBrush(MyTool.ArrayValueToColor(MainForm.resDateTextDetails));
 
@@ -533,6 +543,9 @@ namespace DaldeTro
             m_backBuffer.DrawString(MainForm.m_DateParam, m_font, m_FontBrush, c_POS_TEXT_X_RIGHT - m_txtWidth.Width, c_POS_TEXT_Y);
             m_txtWidth = e.Graphics.MeasureString(MainForm.m_TimeParam, m_font);
             m_backBuffer.DrawString(MainForm.m_TimeParam, m_font, m_FontBrush, c_POS_TEXT_X_RIGHT - m_txtWidth.Width, c_POS_TEXT_Y + c_POS_TEXT_OFFSET_Y);
+
+            m_font.Dispose();
+            m_FontBrush.Dispose();
 
             foreach (MyTransparentButton btn in ButtonContainer)
             {
@@ -778,7 +791,9 @@ namespace DaldeTro
 
                 m_TempMinString += Convert.ToString(m_TempMin);
                 m_EndMinString += Convert.ToString(n);
-                MainForm.m_TimeParam = Convert.ToString(m_TempHour) + ":" + m_TempMinString + " - " + Convert.ToString(m) + ":" + m_EndMinString;
+                // While all-day is on, the range is kept aside and the all-day label stays shown.
+                m_PreviousTimeParam = Convert.ToString(m_TempHour) + ":" + m_TempMinString + " - " + Convert.ToString(m) + ":" + m_EndMinString;
+                MainForm.m_TimeParam = MainForm.b_AllDayEvent ? MainForm.m_AllDay : m_PreviousTimeParam;
             }
             if (b_forceInvalidate)
             {
@@ -822,23 +837,30 @@ namespace DaldeTro
         }
 
         /// <summary>
-        /// Positions each picker from the stored MainForm day, month, hour, minute and year.
-        /// Minutes are reduced to a five-minute step by integer division, for example 37 / 5 = 7.
-        /// SetIndex is called after ListIndex is assigned. The texts are then rebuilt with a null
-        /// sender, so the stored year is kept rather than inferred.
+        /// Keeps the all-day flag and the texts for Cancel, then positions each picker from the
+        /// stored MainForm day, month, hour, minute, duration and year. Minutes are reduced to a
+        /// five-minute step by integer division, for example 37 / 5 = 7. SetIndex is called after
+        /// ListIndex is assigned. The texts are then rebuilt with a null sender, so the stored
+        /// year is kept rather than inferred.
         /// </summary>
         public void UpdateOption()
         {
+            m_OpenAllDay = MainForm.b_AllDayEvent;
+            m_OpenTexts = new string[] { MainForm.m_DateParam, MainForm.m_TimeParam,
+                MainPanel.itemSetDateTime.Param1, MainPanel.itemSetDateTime.Param2 };
             k_DaysList.ListIndex = MainForm.m_Day - 1;
             k_MonthList.ListIndex = MainForm.m_Month - 1;
             k_HourList.ListIndex = MainForm.m_Hour;
             k_MinList.ListIndex = (MainForm.m_Minute / 5);
+            // One duration row per half hour, starting at zero.
+            k_DurationList.ListIndex = (MainForm.m_DurationHours * 60 + MainForm.m_DurationMinutes) / 30;
             m_TempYear = MainForm.m_Year;
 
             k_DaysList.SetIndex(k_DaysList.ListIndex);
             k_MonthList.SetIndex(k_MonthList.ListIndex);
             k_HourList.SetIndex(k_HourList.ListIndex);
             k_MinList.SetIndex(k_MinList.ListIndex);
+            k_DurationList.SetIndex(k_DurationList.ListIndex);
 
             SetDateField(null);
             // Set only after the first SetDateField call, so later picks and year changes repaint
@@ -848,10 +870,13 @@ namespace DaldeTro
 
         /// <summary>
         /// Publishes the working values to MainForm and to the main panel's date/time item, marks
-        /// the app as unsaved, and returns to the main panel.
+        /// the app as unsaved, and returns to the main panel. A day that the month does not have
+        /// keeps the panel open, showing the error text, and publishes nothing.
         /// </summary>
         void ab_SaveButton_Click(object sender, EventArgs e)
         {
+            if (!CheckDate(k_DaysList.ListIndex, k_MonthList.ListIndex, m_TempYear))
+                return;
             MainForm.b_AppIsSaved = false;
             this.b_YearChangedManually = false;
             MainPanel.itemSetDateTime.Param1 = MainForm.m_DateParam;
@@ -867,11 +892,18 @@ namespace DaldeTro
         }
 
         /// <summary>
-        /// Discards the working values: MainForm keeps its stored date, which UpdateOption reloads.
+        /// Discards the working values: MainForm keeps its stored date, which UpdateOption reloads,
+        /// and the all-day flag and the texts go back to how they were when the panel opened.
         /// </summary>
         void ab_CancelButton_Click(object sender, EventArgs e)
         {
             this.b_YearChangedManually = false;
+            if (MainForm.b_AllDayEvent != m_OpenAllDay)
+                ab_SetAllDay_Click(null, null);
+            MainForm.m_DateParam = m_OpenTexts[0];
+            MainForm.m_TimeParam = m_OpenTexts[1];
+            MainPanel.itemSetDateTime.Param1 = m_OpenTexts[2];
+            MainPanel.itemSetDateTime.Param2 = m_OpenTexts[3];
             MainForm.ShowPanel(PanelName.Main);
         }
 
