@@ -77,6 +77,10 @@ namespace DaldeTro.Tests
             Pick("k_DaysList", 30);
             Assert.Equal("Invalid date", MainForm.m_DateParam);
             Assert.Equal("", MainForm.m_TimeParam);
+            // Save keeps the panel open and publishes nothing while the date is impossible.
+            Host.Click(panel, "ab_SaveButton");
+            Assert.Same(panel, Host.Front);
+            Assert.NotEqual("Invalid date", MainPanel.itemSetDateTime.Param1);
 
             Pick("k_MonthList", 1);
             Pick("k_DaysList", 28);
@@ -104,8 +108,17 @@ namespace DaldeTro.Tests
 
             MainForm.ShowPanel(PanelName.SetDate);
             Pick("k_DaysList", 0);
+            Pick("k_DurationList", 0);
+            Host.Click(panel, "ab_AllDayButton");
             Host.Click(panel, "ab_CancelButton");
             Assert.Equal(29, MainForm.m_Day);
+            // Cancel also takes back all-day and the texts, and the duration picker reopens on
+            // the stored duration.
+            Assert.False(MainForm.b_AllDayEvent);
+            Assert.Equal(Weekday(leap, 2, 29) + " 29 Feb, " + leap, MainForm.m_DateParam);
+            Assert.Equal("9:45 - 11:15", MainPanel.itemSetDateTime.Param2);
+            MainForm.ShowPanel(PanelName.SetDate);
+            Assert.Equal("9:45 - 11:15", MainForm.m_TimeParam);
         }
 
         [Theory]
@@ -115,11 +128,32 @@ namespace DaldeTro.Tests
         public void ListPanelPickIsSavedOnMainRow(int row, string text)
         {
             Host.Start();
-            Host.OpenRow(row);
+            // A red selected radio image shows which rows draw it.
+            string radio = Path.Combine(Host.ProgramDir, "Skins", "Jungle", "QVGA", "radio.selected.png");
+            byte[] blank = File.ReadAllBytes(radio);
+            using (Bitmap red = new Bitmap(12, 12))
+            {
+                using (Graphics g = Graphics.FromImage(red))
+                    g.Clear(Color.Red);
+                red.Save(radio, System.Drawing.Imaging.ImageFormat.Png);
+            }
+            try
+            {
+                Host.OpenRow(row);
+            }
+            finally
+            {
+                File.WriteAllBytes(radio, blank);
+            }
             Control panel = Host.Front;
             KRadioControl list = Host.Get<KRadioControl>(panel.GetType(), "k_RadioList");
             int index = Array.IndexOf(new[] { MainForm.m_RepeatValue, MainForm.m_CategoriesValue, MainForm.m_AlarmValue }[row - 1], text);
             Host.Tap(list, 20, index * list.ItemHeight + 5);
+            Host.Paint(list);
+            Bitmap frame = Host.Get<Bitmap>(list, "m_backBufferBitmap");
+            int radioX = list.ItemWidth - 25 + 6, radioY = list.ItemHeight / 2;
+            Assert.Equal(Color.Red.ToArgb(), frame.GetPixel(radioX, index * list.ItemHeight + radioY).ToArgb());
+            Assert.NotEqual(Color.Red.ToArgb(), frame.GetPixel(radioX, radioY).ToArgb());
             Host.Click(panel, "ab_CancelButton");
             Assert.Equal(0, new[] { MainForm.m_RepeatIndex, MainForm.m_CategoriesIndex, MainForm.m_AlarmIndex }[row - 1]);
 

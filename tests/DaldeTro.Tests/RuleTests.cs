@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.IO;
+using System.Windows.Forms;
 using Xunit;
 
 namespace DaldeTro.Tests
@@ -33,6 +34,8 @@ namespace DaldeTro.Tests
                 "resSubject = \"Say \"hi\" now\"  ",
                 "unknownKey = 1",
                 "res Category3=Work",
+                "resOkButton =",
+                "no equals sign here",
                 "resNoteInputText = 1, 2, 3",
                 "Vibration = 0" });
             MainForm.m_FileLanguage = "Rules.txt";
@@ -42,6 +45,7 @@ namespace DaldeTro.Tests
                 Assert.Equal("Say hi now", MainForm.m_Subject);
                 Assert.Equal("Location", MainForm.m_Location);
                 Assert.Equal("Work", MainForm.m_CategoriesValue[2]);
+                Assert.Equal("", MainForm.m_OkButton);
                 Assert.Equal(new byte[] { 1, 2, 3 }, MainForm.resNoteInputText);
                 Assert.False(MainForm.m_bVibrationON);
 
@@ -101,23 +105,88 @@ namespace DaldeTro.Tests
         }
 
         [Fact]
+        public void PickerListWithoutHandlerShortOrSlowlyReleasedSettlesOnARow()
+        {
+            Host.Start();
+            KListControl picker = new KListControl();
+            picker.ItemWidth = 40;
+            picker.ItemHeight = 27;
+            picker.SetBgImage = new Bitmap(40, 135);
+            picker.AddItem("1");
+            picker.AddItem("2");
+            Host.Tap(picker, 5, 100);
+            Assert.Equal(-1, picker.SelectedIndex);
+            Host.Drag(picker, 5, 60, 20);
+            Host.Paint(picker);
+            Host.Tap(picker, 5, 5);
+            Assert.Equal(0, picker.SelectedIndex);
+
+            // A long drag whose last move is too short to give a speed still snaps to a row.
+            for (int i = 3; i <= 20; i++)
+                picker.AddItem(i.ToString());
+            Host.Mouse(picker, "OnMouseDown", 5, 100);
+            Host.Mouse(picker, "OnMouseMove", 5, 40);
+            Host.Mouse(picker, "OnMouseMove", 5, 39);
+            Host.Mouse(picker, "OnMouseUp", 5, 39);
+            Timer timer = Host.Get<Timer>(picker, "m_timer");
+            Host.WaitFor(() => !timer.Enabled);
+            Assert.False(timer.Enabled);
+            Assert.Equal(0, Host.Get<int>(picker, "m_yOffset") % 27);
+        }
+
+        [Fact]
+        public void RadioTapBelowLastItemPicksNothingAndShortListDoesNotScroll()
+        {
+            Host.Start();
+            KRadioControl radio = new KRadioControl();
+            radio.Size = new Size(200, 175);
+            radio.ItemWidth = 200;
+            radio.ItemHeight = 35;
+            radio.AddItem("Daily", null, null, null, null);
+            radio.AddItem("Weekly", null, null, null, null);
+            Host.Tap(radio, 20, 150);
+            Assert.Equal(-1, radio.SelectedIndex);
+            Host.Drag(radio, 20, 60, 20);
+            Host.Tap(radio, 20, 5);
+            Assert.Equal(0, radio.SelectedIndex);
+        }
+
+        [Fact]
         public void ContactTapBelowLastRowPicksNothingAndShortListDoesNotScroll()
         {
             Host.Start();
+            // Without its placeholder picture a contact with no photo is drawn without one.
+            string skin = MainForm.m_PathSkin;
+            MainForm.m_PathSkin = "Missing";
             KContactControl list = new KContactControl();
             list.Size = new Size(214, 214);
             list.ItemWidth = 214;
             list.ItemHeight = 40;
             string picked = null;
-            list.OnPickContact += delegate(object number) { picked = (string)number; };
             list.AddItem("Alice", "111", null);
             list.AddItem("Bob", "222", null);
+            MainForm.m_PathSkin = skin;
+            Host.Paint(list);
+            // A tap with no handler attached only selects the row.
+            Host.Tap(list, 50, 5);
+            list.OnPickContact += delegate(object number) { picked = (string)number; };
 
             Host.Tap(list, 50, 150);
             Assert.Null(picked);
             Host.Drag(list, 50, 60, 20);
             Host.Tap(list, 50, 5);
             Assert.Equal("111", picked);
+
+            // A fling whose last move gives the lowest speed stops its timer.
+            for (int i = 0; i < 8; i++)
+                list.AddItem("Carl" + i, "3" + i, null);
+            Host.Mouse(list, "OnMouseDown", 50, 150);
+            Host.Mouse(list, "OnMouseMove", 50, 90);
+            Host.Mouse(list, "OnMouseMove", 50, 87);
+            Host.Mouse(list, "OnMouseUp", 50, 87);
+            Timer timer = Host.Get<Timer>(list, "m_timer");
+            Host.WaitFor(() => !timer.Enabled);
+            Assert.False(timer.Enabled);
         }
     }
 }

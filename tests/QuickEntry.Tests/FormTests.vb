@@ -74,6 +74,23 @@ Public Class FormTests
         Assert.Equal(New String() {"Inserire l'oggetto dell'appuntamento."}, texts.ToArray())
         Assert.Empty(Lines("appointments.txt"))
 
+        ' 31 April saves nothing and opens no details; the form stays open.
+        form.Anno = 2027
+        form.Mese = 3
+        form.Giorno = 31
+        Ctl(Of TextBox)(form, "tbOggetto").Text = "Dentist"
+        Menu(form, "MenuFine")
+        Dim opened = False
+        Using WhenOpen(Of DaldeTro.DetailsForm)(Sub(details)
+                                                    opened = True
+                                                    Menu(details, "MenuCancel")
+                                                End Sub)
+            Tap(form, "pbDettagli")
+        End Using
+        Assert.False(opened)
+        Assert.Empty(Lines("appointments.txt"))
+        Assert.False(form.IsDisposed)
+
         form.Anno = 2027
         form.Mese = 2
         form.Giorno = 17
@@ -131,7 +148,7 @@ Public Class FormTests
     Public Sub SettingsFileReplacesTextsAndMonthNames()
         Dim file As String = Path.Combine(ProgramDir, "settings.txt")
         Dim months = New String() {"January", "February", "March", "April", "May", "June", "July", "August", "September", "October", "November", "December"}
-        Dim lines As New List(Of String) From {"# resSubject = ""Commented""", "resSubject = ""Subject:"" ", "resOkButton=Save"}
+        Dim lines As New List(Of String) From {"# resSubject = ""Commented""", "  indented comment", "resSubject = ""Subject:"" ", "resOkButton=Save"}
         For Each m In months
             lines.Add("res" & m & " = """ & m & """")
         Next
