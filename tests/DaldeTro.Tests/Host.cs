@@ -96,6 +96,21 @@ namespace DaldeTro.Tests
             Mouse(c, "OnMouseUp", x, toY);
         }
 
+        /// <summary>
+        /// Drags a list from fromY to toY with a last move of slow pixels, then waits for its
+        /// glide timer to stop and returns that timer.
+        /// </summary>
+        public static Timer Fling(Control c, int x, int fromY, int toY, int slow)
+        {
+            Mouse(c, "OnMouseDown", x, fromY);
+            Mouse(c, "OnMouseMove", x, toY + slow);
+            Mouse(c, "OnMouseMove", x, toY);
+            Mouse(c, "OnMouseUp", x, toY);
+            Timer timer = Get<Timer>(c, "m_timer");
+            WaitFor(() => !timer.Enabled);
+            return timer;
+        }
+
         public static void Paint(Control c)
         {
             using (Bitmap bmp = new Bitmap(c.Width, c.Height))

@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using System.IO;
-using System.Windows.Forms;
 using Xunit;
 
 namespace DaldeTro.Tests
@@ -124,13 +123,7 @@ namespace DaldeTro.Tests
             // A long drag whose last move is too short to give a speed still snaps to a row.
             for (int i = 3; i <= 20; i++)
                 picker.AddItem(i.ToString());
-            Host.Mouse(picker, "OnMouseDown", 5, 100);
-            Host.Mouse(picker, "OnMouseMove", 5, 40);
-            Host.Mouse(picker, "OnMouseMove", 5, 39);
-            Host.Mouse(picker, "OnMouseUp", 5, 39);
-            Timer timer = Host.Get<Timer>(picker, "m_timer");
-            Host.WaitFor(() => !timer.Enabled);
-            Assert.False(timer.Enabled);
+            Assert.False(Host.Fling(picker, 5, 100, 39, 1).Enabled);
             Assert.Equal(0, Host.Get<int>(picker, "m_yOffset") % 27);
         }
 
@@ -180,13 +173,7 @@ namespace DaldeTro.Tests
             // A fling whose last move gives the lowest speed stops its timer.
             for (int i = 0; i < 8; i++)
                 list.AddItem("Carl" + i, "3" + i, null);
-            Host.Mouse(list, "OnMouseDown", 50, 150);
-            Host.Mouse(list, "OnMouseMove", 50, 90);
-            Host.Mouse(list, "OnMouseMove", 50, 87);
-            Host.Mouse(list, "OnMouseUp", 50, 87);
-            Timer timer = Host.Get<Timer>(list, "m_timer");
-            Host.WaitFor(() => !timer.Enabled);
-            Assert.False(timer.Enabled);
+            Assert.False(Host.Fling(list, 50, 150, 87, 3).Enabled);
         }
     }
 }
