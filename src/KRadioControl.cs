@@ -477,9 +477,10 @@ namespace DaldeTro
 			if (Math.Abs(e.Y - m_mouseDownY) < m_itemHeight / 2)
 			{
 				// A tap below the last item selects nothing.
-				if (FindIndex(e.Y) < m_items.Count)
+				int tappedIndex = FindIndex(e.Y);
+				if (tappedIndex < m_items.Count)
 				{
-					m_selectedIndex = FindIndex(e.Y);
+					m_selectedIndex = tappedIndex;
 					if (m_selectedItem != null)
 					{
 						m_selectedItem.Selected = false;
