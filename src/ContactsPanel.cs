@@ -336,11 +336,11 @@ namespace DaldeTro
         /// </summary>
         public void PopulateContactList()
         {
-            OutlookSession OLContact = new OutlookSession();
-            ContactCollection OLGetContact = OLContact.Contacts.Items.Restrict(@"[MobileTelephoneNumber] <> """"");
-            for (int i = 0; i < OLGetContact.Count; i++)
+            OutlookSession OLSession = new OutlookSession();
+            ContactCollection OLContacts = OLSession.Contacts.Items.Restrict(@"[MobileTelephoneNumber] <> """"");
+            for (int i = 0; i < OLContacts.Count; i++)
             {
-                k_ContactList.Invoke(new EventHandler(kListAddItem), OLGetContact[i], EventArgs.Empty);
+                k_ContactList.Invoke(new EventHandler(kListAddItem), OLContacts[i], EventArgs.Empty);
             }
             m_bContactLoaded = true;
         }
@@ -350,8 +350,8 @@ namespace DaldeTro
         /// </summary>
         private void kListAddItem(object obj, EventArgs e)
         {
-            Microsoft.WindowsMobile.PocketOutlook.Contact predato = (Microsoft.WindowsMobile.PocketOutlook.Contact)obj;
-            k_ContactList.AddItem(predato.FileAs, predato.MobileTelephoneNumber, predato.Picture);
+            Microsoft.WindowsMobile.PocketOutlook.Contact contact = (Microsoft.WindowsMobile.PocketOutlook.Contact)obj;
+            k_ContactList.AddItem(contact.FileAs, contact.MobileTelephoneNumber, contact.Picture);
         }
         /// <summary>
         /// Presses any button under the touch point, with a short vibration when vibration is on,

@@ -111,9 +111,9 @@ namespace DaldeTro
 			Graphics gx  = Graphics.FromImage(m_BackImage);
 			try
 			{
-				System.IntPtr hdc, tmp;
+				System.IntPtr hdc, hdcSrc;
 				hdc = e.Graphics.GetHdc();
-				tmp = gx.GetHdc();
+				hdcSrc = gx.GetHdc();
 
                 // Alpha Blending code
                 BlendFunction blendFunction = new BlendFunction();
@@ -131,7 +131,7 @@ namespace DaldeTro
                   0, // int nYDest,
                   Screen.PrimaryScreen.Bounds.Width, // int nWidthDest,
                   Screen.PrimaryScreen.Bounds.Height, // int nHeightDest,
-                  tmp, // HDC hdcSrc, 
+                  hdcSrc, // HDC hdcSrc, 
                   0, // int nXSrc,
                   0, // int nYSrc,
                   m_BackImage.Width, // int nWidthSrc,
@@ -139,12 +139,12 @@ namespace DaldeTro
                   blendFunction); // BLENDFUNCTION blendFunction);
 
                 // Edges, not a size: at scale 2 the box spans from 20,100 to 460,496.
-                Rectangle r11 = new Rectangle(c_MSGBOX_POS_X, c_MSGBOX_POS_Y,
+                Rectangle rcDest = new Rectangle(c_MSGBOX_POS_X, c_MSGBOX_POS_Y,
 					c_MSGBOX_POS_X + c_MSGBOX_WIDTH, c_MSGBOX_POS_Y + c_MSGBOX_HEIGHT);
-				m_MessageBox.Draw(hdc, ref r11, IntPtr.Zero);
+				m_MessageBox.Draw(hdc, ref rcDest, IntPtr.Zero);
 
 				e.Graphics.ReleaseHdc(hdc);
-				gx.ReleaseHdc(tmp);
+				gx.ReleaseHdc(hdcSrc);
 			}
 			finally
 			{

@@ -830,12 +830,12 @@ namespace DaldeTro
             // 
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Inherit;
             this.Name = "KContactControl";
-            this.Click += new System.EventHandler(this.KListControl_Click);
+            this.Click += new System.EventHandler(this.KContactControl_Click);
             this.ResumeLayout(false);
 
         }
 
-        private void KListControl_Click(object sender, EventArgs e)
+        private void KContactControl_Click(object sender, EventArgs e)
         {
 
         }

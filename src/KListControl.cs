@@ -229,7 +229,7 @@ namespace DaldeTro
                 }
                 else
                 {
-                    BreakVelocity();
+                    BrakeVelocity();
                 }
 
                 Invalidate ();
@@ -237,7 +237,7 @@ namespace DaldeTro
         }
 
         private int  rest;	//	対象となる項目の Ｙ座標
-        int  i;				//	毎回移動する値
+        int  brakeStep;		//	毎回移動する値
         int  dec;			//	[ rest ] が多ければ、残りを減算にする
         private bool b_BrakeVelocity = false;
         /// <summary>
@@ -247,7 +247,7 @@ namespace DaldeTro
         /// exactly. With 60 pixel rows and offset 130, rest is 10, the nearer side, so the step is
         /// -1 and ten ticks later the offset is 120; at 170 rest is 50, so it steps +1 to 180.
         /// </summary>
-        private void BreakVelocity ()
+        private void BrakeVelocity ()
         {
             if( ! b_BrakeVelocity ){
                 rest = m_yOffset % m_itemHeight;
@@ -256,17 +256,17 @@ namespace DaldeTro
                 // A step of 2 can overshoot an odd distance by one pixel, e.g. offset 121 ends at
                 // 119, which AdjustPosition rounds back to 120.
                 if( this.StepVelocity> 2 )
-                    i = 2;
+                    brakeStep = 2;
                 else
-                    i = 1;
+                    brakeStep = 1;
 
                 // Equal distances, such as 30 in a 60 pixel row, go back toward the earlier row.
                 if ( rest == dec )
-                    i = -i;
+                    brakeStep = -brakeStep;
                 b_BrakeVelocity = true;
             }
-            rest += i;
-            m_yOffset += i;
+            rest += brakeStep;
+            m_yOffset += brakeStep;
 
             if (rest <= 0 || rest >= m_itemHeight)
             {
@@ -446,7 +446,7 @@ namespace DaldeTro
             else
             {
                 // Hands the last drag velocity to the timer and clears the brake flag so
-                // BreakVelocity recomputes its step for this fling.
+                // BrakeVelocity recomputes its step for this fling.
                 m_timer.Enabled   = true;
                 b_BrakeVelocity = false;
             }

@@ -599,13 +599,13 @@ namespace DaldeTro
 			// 
 			this.AutoScaleMode = AutoScaleMode.Inherit;
 			this.Name = "KRadioControl";
-			this.Click += new System.EventHandler(this.KListControl_Click);
+			this.Click += new System.EventHandler(this.KRadioControl_Click);
 			this.ResumeLayout(false);
 
 		}
 		#endregion
 
-		private void KListControl_Click(object sender, EventArgs e)
+		private void KRadioControl_Click(object sender, EventArgs e)
 		{
 		}
 	}
