@@ -368,8 +368,7 @@ namespace DaldeTro
         public void SetRadioField(object sender)
         {
             // Checked current received index
-            int index = (int)sender;
-            m_Index = index;
+            m_Index = (int)sender;
         }
 
 

@@ -508,8 +508,7 @@ namespace DaldeTro
 
             // Index values follow the order of m_RepeatValue; any value outside 0 to 4 matches no
             // case, and no recurrence is set here.
-            int pos = MainForm.m_RepeatIndex;
-            switch (pos)
+            switch (MainForm.m_RepeatIndex)
             {
                 case 1: //m_RepeatValue = {"Does not repeat", "Daily", "Weekly", "Monthly", "Yearly"};
                     appt.RecurrencePattern.RecurrenceType = RecurrenceType.Daily;

@@ -149,7 +149,7 @@ namespace DaldeTro
 			finally
 			{
 				if(gx != null)
-					((System.IDisposable)gx).Dispose();
+					gx.Dispose();
 			}
 
 			Font big1 = new Font("Tahoma", 11, FontStyle.Bold);

@@ -224,7 +224,7 @@ namespace DaldeTro
             get
             {
                 // Throws for an index outside 0..Count-1, as List<T> does.
-                return ( ( IKContactItem )m_items[ index ] );
+                return ( m_items[ index ] );
             }
         }
 
@@ -324,7 +324,7 @@ namespace DaldeTro
             item.m_NameTextColor = new SolidBrush(this.NameTextColor);
             item.m_NumberTextColor = new SolidBrush(this.NumberTextColor);
             item.m_SelectedColor = new SolidBrush(this.SelectedColor);
-            this.AddItem((IKContactItem)item);
+            this.AddItem(item);
         }
         public void AddItem( IKContactItem item )
         {
@@ -499,7 +499,7 @@ namespace DaldeTro
                 }
 
                 // Start to draw items at zero position of back buffer
-                startIndex = FindIndex(m_Bounds.Top);;
+                startIndex = FindIndex(m_Bounds.Top);
                 // FindIndex returns -1 only when the top row index is at or past Count, e.g. for
                 // an empty list.
                 if (startIndex == -1)

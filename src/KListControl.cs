@@ -427,7 +427,7 @@ namespace DaldeTro
                         m_selectedItem.Selected = false;
                     }
 
-                    m_selectedIndex  = FindIndex (e.Y);
+                    m_selectedIndex  = clickedIndex;
                     m_selectedItem   = m_items [m_selectedIndex];
                     m_selectedItem.Selected = true;
                 }
@@ -519,9 +519,7 @@ namespace DaldeTro
         // get index of the item at a given y co-ord
         private int FindIndex (int y)
         {
-            int itemIndex;
-            itemIndex = (y + m_yOffset - m_Bounds.Top) / m_itemHeight;
-            return itemIndex;
+            return (y + m_yOffset - m_Bounds.Top) / m_itemHeight;
         }
         // member variables
         private int                     m_maxVelocity   = 10;

@@ -303,8 +303,7 @@ namespace DaldeTro
 
 					// Only the single-line layout shortens Param1; the two-line layout draws both
 					// parameters at full length.
-					string Text = SetMaxDimText(gx, rText.Width, m_Param1, m_FontRegular);
-					gx.DrawString(Text,
+					gx.DrawString(SetMaxDimText(gx, rText.Width, m_Param1, m_FontRegular),
 						m_FontRegular,
 						m_TextParamColor, 
 						rText,						

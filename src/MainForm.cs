@@ -295,7 +295,7 @@ namespace DaldeTro
 			m_Year = DateTime.Now.Year;
 			
             // Set Date and Time Parameters			
-            index = Convert.ToInt16(MyTool.TrovaGiorno(m_Day, m_Month, m_Year));
+            index = MyTool.TrovaGiorno(m_Day, m_Month, m_Year);
 			// For 5 March with TrovaGiorno returning 2, the text is the third day name, "5", the
 			// third month name, a comma and the year; TrovaGiorno must return 0 to 6 for the
 			// lookup to succeed.

@@ -306,8 +306,7 @@ namespace DaldeTro
         /// </summary>
         public static Color ArrayValueToColor(byte[] colorArray)
         {
-            Color aColor = Color.FromArgb(colorArray[0], colorArray[1], colorArray[2]);
-            return aColor;
+            return Color.FromArgb(colorArray[0], colorArray[1], colorArray[2]);
         }
 
 

@@ -185,10 +185,7 @@ namespace DaldeTro
 
             // A new Graphics is taken on the skin bitmap for each paint; the using block disposes
             // it when painting ends.
-            Graphics imageGraphics = Graphics.FromImage(m_BackImage);
-
-            // Create a graphics object for the backbuffer.
-            using (Graphics backBufferGraphics = imageGraphics)
+            using (Graphics backBufferGraphics = Graphics.FromImage(m_BackImage))
             {
                 // Raw device contexts are needed because AlphaBlend works on HDCs. Both must be
                 // released before the Graphics objects are used again or disposed.

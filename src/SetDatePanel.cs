@@ -644,9 +644,9 @@ namespace DaldeTro
                     }
                 }
 
-                // MyTool.TrovaGiorno's result, converted to Int16, indexes MainForm.m_DaysValue to
-                // give the weekday text in "<weekday> <day> <month>, <year>".
-                i = Convert.ToInt16(MyTool.TrovaGiorno(k_DaysList.ListIndex, k_MonthList.ListIndex, m_TempYear));
+                // MyTool.TrovaGiorno's result indexes MainForm.m_DaysValue to give the weekday text
+                // in "<weekday> <day> <month>, <year>".
+                i = MyTool.TrovaGiorno(k_DaysList.ListIndex, k_MonthList.ListIndex, m_TempYear);
                 MainForm.m_DateParam = MainForm.m_DaysValue[i] + " " + k_DaysList.ListIndex + " " +
                 MainForm.m_MonthsValue[k_MonthList.ListIndex - 1] + ", " + Convert.ToString(m_TempYear);
                 m_TempDay = k_DaysList.ListIndex;
