@@ -193,13 +193,13 @@ namespace DaldeTro
                 IntPtr hdc_src = backBufferGraphics.GetHdc();
 
                 BlendFunction bf = new BlendFunction();
-                bf.BlendOp = 0x00;
-                bf.BlendFlags = 0x00;
+                bf.BlendOp = BLENDOP.AC_SRC_OVER;
+                bf.BlendFlags = AC_BLEND.Zero;
                 // Constant opacity of 180 out of 255, so the background is drawn about 70 percent
                 // opaque over what is already on screen. AlphaFormat 0 ignores any per-pixel alpha
                 // in the bitmap.
                 bf.SourceConstantAlpha = 180;
-                bf.AlphaFormat = 0x00;
+                bf.AlphaFormat = AC_FORMAT.Zero;
                 PlatformAPIs.AlphaBlend(hdc_dest, 0, 0, Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height, hdc_src, 0, 0, m_BackImage.Width, m_BackImage.Height, bf);
 
                 e.Graphics.ReleaseHdc(hdc_dest);

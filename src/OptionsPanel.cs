@@ -203,11 +203,11 @@ namespace DaldeTro
                 IntPtr dc2 = g.GetHdc();
                 BlendFunction bf = new BlendFunction();
                 bf.BlendOp = PlatformAPIs.AC_SRC_OVER;
-                bf.BlendFlags = 0;
+                bf.BlendFlags = AC_BLEND.Zero;
                 // Constant alpha 235 out of 255 with no per-pixel alpha, so the background is
                 // drawn almost opaque and a little of the destination shows through.
                 bf.SourceConstantAlpha = 235;
-                bf.AlphaFormat = 0;
+                bf.AlphaFormat = AC_FORMAT.Zero;
                 // Stretches the whole background image to the primary screen size, whatever its
                 // own size.
                 PlatformAPIs.AlphaBlend(dc, 0, 0, Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height, dc2, 0, 0, m_BackImage.Width, m_BackImage.Height, bf);
