@@ -182,7 +182,7 @@ namespace DaldeTro
                 this.Bounds.Left, this.Bounds.Top, this.Bounds.Width, this.Bounds.Height);
             CreateBackBuffer();
             m_backgroundImg = null;
-            // CodeBase gives the assembly path, so the skin folder is resolved next to the
+            // Location gives the assembly path, so the skin folder is resolved next to the
             // executable.
             string AppPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
             string sFilename = AppPath + "/Skins/" + MainForm.m_PathSkin + "/bg.contacts.jpg";
